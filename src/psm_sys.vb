@@ -103,12 +103,12 @@ Public Class psm_sys
         ' because Replace is case-sensitive and the patterns below are upper case. For example,
         ' "C:\App\MLOCAL\AC\x.dll" gives "C:\APP\MLOCAL\AC", or "C:\APP" when ReplText is set.
         Dim aPath As String = Reflection.Assembly.GetExecutingAssembly.Location
-        Dim c As Long = aPath.Length - 1
+        Dim c As Integer = aPath.Length - 1
         Do While (aPath.Substring(c, 1) <> "\")
             c -= 1
         Loop
         aPath = aPath.Substring(0, c).ToUpper
-        If ReplText = True Then
+        If ReplText Then
             aPath = Replace(aPath, "\MLOCAL\AC", "")
             aPath = Replace(aPath, "\MREMOTE\AC", "")
             aPath = Replace(aPath, "\MLOCAL\OLD", "")
@@ -158,13 +158,12 @@ Public Class psm_sys
     Public Shared Function sys_GetUserA() As String
         Dim sBuffer As String
         Dim lSize As Integer
-        Dim lAPIResult As Integer
         Dim s As String
         sBuffer = New String(" "c, 25)
         lSize = 25
         ' If the name does not fit in 25 characters, the buffer holds no null character. InStr
         ' then returns 0, Left gets -1 and throws, and "default_user" is returned.
-        lAPIResult = GetUserName(sBuffer, lSize)
+        GetUserName(sBuffer, lSize)
         Try
             s = Left(sBuffer, (InStr(sBuffer, vbNullChar) - 1))
         Catch ex As Exception
@@ -312,8 +311,7 @@ Public Class psm_sys
         Dim d As String = ""
         Try
             For j As Integer = 0 To b.Length - 1
-                Dim ss As String = IIf(b(j) = True, "1", "0")
-                d += ss
+                d += IIf(b(j), "1", "0")
             Next
             Return d
         Catch ex As Exception
