@@ -33,11 +33,11 @@ Namespace obmevel
     ''' Format follows the current culture, so a comma separator is swapped for a dot. For example,
     ''' 12.5 with "000.00" gives "012.50".
     ''' </summary>
-    Public Function FX(Optional ByVal Frm As String = "000.00") As String
+    Public Function FX(Optional ByVal Frm As String = F_PIK) As String
         Return Replace(Format(px, Frm), ",", ".")
     End Function
 
-    Public Function FY(Optional ByVal frm As String = "000.00") As String
+    Public Function FY(Optional ByVal frm As String = F_PIK) As String
         Return Replace(Format(py, frm), ",", ".")
     End Function
 
@@ -82,7 +82,7 @@ Public Class psmPoint3d
         End Set
     End Property
 
-    Public Function FZ(Optional ByVal frm As String = "000.00") As String
+    Public Function FZ(Optional ByVal frm As String = F_PIK) As String
         Return Replace(Format(z, frm), ",", ".")
     End Function
 
@@ -135,8 +135,7 @@ End Class
         Try
             Dim key As String = Me.Item(index).Split(":"c)(0)
             Dim val As String = Me.Item(index).Split(":"c)(1)
-            Dim dic As Dict = New Dict(key, val)
-            Return dic
+            Return New Dict(key, val)
         Catch ex As Exception
             Return Nothing
         End Try
