@@ -123,7 +123,7 @@ Public Class psm_sys
 
 
 
-    Public Shared Sub SET_INIT_NEW(ByVal for_ac2007_2007 As Boolean, ByVal dateApp As String)
+    Public Shared Sub SET_INIT_NEW(ByVal for_ac As Boolean, ByVal dateApp As String)
         'Открыть пути и необходимые файлы
 
         Try
