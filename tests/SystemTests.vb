@@ -1,11 +1,10 @@
 Imports System.Reflection
 Imports System.Windows.Forms
 
-' Jobs 4-8: organisation check, work folder, sub-folders, PC user and PC names
+' Jobs 1 and 4-8: load-time init, organisation check, work folder, sub-folders, PC user and PC names
 Public Class SystemTests
-    <Fact>
-    Public Sub OrganisationCheckPassesUnlistedAndShowsServerError()
-        Dim titles As New List(Of String)
+    ' Closes every MsgBox shown while it runs and keeps its title
+    Private Function StartMessageCloser(ByVal titles As List(Of String)) As Timer
         Dim closer As New Timer With {.Interval = 200}
         AddHandler closer.Tick, Sub()
                                     For Each f As Form In New List(Of Form)(Application.OpenForms.Cast(Of Form))
@@ -14,6 +13,13 @@ Public Class SystemTests
                                     Next
                                 End Sub
         closer.Start()
+        Return closer
+    End Function
+
+    <Fact>
+    Public Sub OrganisationCheckPassesUnlistedAndShowsServerError()
+        Dim titles As New List(Of String)
+        Dim closer As Timer = StartMessageCloser(titles)
         Try
             psm_sys.OrgID = 0
             Assert.Equal(0, psm_sys.IsCorrectUser())
@@ -26,6 +32,26 @@ Public Class SystemTests
         Finally
             closer.Stop()
             psm_sys.OrgID = 0
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub LoadTimeInitReadsTheUserFileBesidePsmUi()
+        ' The work folder is upper-cased, so only a root folder with an upper-case name is found
+        Dim root As String = "/PSMATM_" & Path.GetRandomFileName().ToUpper
+        Directory.CreateDirectory(root)
+        Dim titles As New List(Of String)
+        Dim closer As Timer = StartMessageCloser(titles)
+        Try
+            File.Copy(GetType(psm_sys).Assembly.Location, root & "\psmatm.dll")
+            File.WriteAllText(root & "\" & Environment.UserName & ".usr", "77")
+            Dim sys As Type = Assembly.LoadFile(root & "\psmatm.dll").GetType("psm_atm.psm_sys")
+            sys.GetMethod("SET_INIT_NEW").Invoke(Nothing, {False, "15.12.2026"})
+            Assert.Empty(titles)
+            Assert.Equal({77, 0, "15.12.2026"}, {sys.GetField("OrgID").GetValue(Nothing), sys.GetField("Psm_Status").GetValue(Nothing), sys.GetField("DATA_MAKE").GetValue(Nothing)})
+        Finally
+            closer.Stop()
+            Directory.Delete(root, True)
         End Try
     End Sub
 

@@ -1,6 +1,6 @@
 Imports psm_atm.psm_u_data
 
-' Jobs 1-2: the current PC user's data file
+' Job 2: the current PC user's data file
 Public Class UserDataTests
     Private Function NewFolder() As String
         Dim folder As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
